@@ -5,7 +5,7 @@ Imports System.Drawing
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 
-Partial Class Frm_StockCard
+Partial Public Class Frm_StockCard
     Inherits System.Web.UI.Page
 
     Protected WithEvents ScriptManager1 As Global.System.Web.UI.ScriptManager
