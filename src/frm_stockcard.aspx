@@ -2,7 +2,7 @@
 <%@ Register Namespace="AjaxControlToolkit" Assembly="App" TagPrefix="ajaxToolkit" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>Stock Card</title></head>
+<head runat="server"><meta charset="utf-8" /><title>Stock Card</title></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
@@ -16,12 +16,12 @@
     <asp:RadioButton ID="RdoBetweenDate" runat="server" Text="Between" AutoPostBack="true" />
     <asp:UpdatePanel ID="UdPnlStartDate" runat="server"><ContentTemplate>
       <asp:TextBox ID="TxtStartDate" runat="server" />
-      <asp:ImageButton ID="BtnStartDate" runat="server" ImageUrl="data:image/gif;base64,R0lGODlhAQABAAAAACw=" Width="16" Height="16" BorderWidth="1" />
+      <asp:ImageButton ID="BtnStartDate" runat="server" ImageUrl="blank.gif" Width="16" Height="16" BorderWidth="1" />
       <ajaxToolkit:CalendarExtender ID="StartDateExtend" runat="server" TargetControlID="TxtStartDate" PopupButtonID="BtnStartDate" Format="d/M/yyyy" />
     </ContentTemplate></asp:UpdatePanel>
     <asp:UpdatePanel ID="UdPnlEndDate" runat="server"><ContentTemplate>
       <asp:TextBox ID="TxtEndDate" runat="server" />
-      <asp:ImageButton ID="BtnEndDate" runat="server" ImageUrl="data:image/gif;base64,R0lGODlhAQABAAAAACw=" Width="16" Height="16" BorderWidth="1" />
+      <asp:ImageButton ID="BtnEndDate" runat="server" ImageUrl="blank.gif" Width="16" Height="16" BorderWidth="1" />
       <ajaxToolkit:CalendarExtender ID="EndDateExtend" runat="server" TargetControlID="TxtEndDate" PopupButtonID="BtnEndDate" Format="d/M/yyyy" />
     </ContentTemplate></asp:UpdatePanel>
   </ContentTemplate></asp:UpdatePanel>
