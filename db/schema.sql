@@ -10,3 +10,31 @@ CREATE TABLE IF NOT EXISTS StaffProductLevel (
   ProductLevelID INT NOT NULL,
   PRIMARY KEY (StaffID, ProductLevelID)
 ) CHARACTER SET utf8mb4;
+
+CREATE TABLE IF NOT EXISTS MaterialGroup (
+  MaterialGroupID INT PRIMARY KEY,
+  MaterialGroupName VARCHAR(100) NOT NULL
+) CHARACTER SET utf8mb4;
+
+CREATE TABLE IF NOT EXISTS MaterialDept (
+  MaterialDeptID INT PRIMARY KEY,
+  MaterialGroupID INT NOT NULL,
+  MaterialDeptName VARCHAR(100) NOT NULL
+) CHARACTER SET utf8mb4;
+
+CREATE TABLE IF NOT EXISTS Material (
+  MaterialID INT PRIMARY KEY,
+  MaterialDeptID INT NOT NULL,
+  MaterialCode INT NOT NULL UNIQUE,
+  MaterialName VARCHAR(100) NOT NULL,
+  UnitName VARCHAR(50) NOT NULL
+) CHARACTER SET utf8mb4;
+
+-- Qty and CostEx (ex VAT) are + when received and - when issued.
+CREATE TABLE IF NOT EXISTS StockMove (
+  ProductLevelID INT NOT NULL,
+  MaterialID INT NOT NULL,
+  MoveDate DATE NOT NULL,
+  Qty DECIMAL(12,2) NOT NULL,
+  CostEx DECIMAL(12,2) NOT NULL
+) CHARACTER SET utf8mb4;

@@ -242,10 +242,10 @@ Partial Public Class Frm_StockCard
 
             Dim dt_head As New DataTable
             dt_head = Session("dt_header")
-            For i As Integer = 0 To 0 + dt_head.Rows.Count - 1
+            For i As Integer = 0 To 3 + dt_head.Rows.Count - 1
 
-                ' Cells 0 and 1 are code and name and stay left-aligned; the other cells up to the
-                ' header-row count are right-aligned.
+                ' Cells 0 and 1 are code and name and stay left-aligned; the unit and the figure
+                ' cells after them, one a header row, are right-aligned.
                 If i = 0 Or i = 1 Then
                     e.Row.Cells(i).HorizontalAlign = HorizontalAlign.Left
                 Else
@@ -272,6 +272,33 @@ Partial Public Class Frm_StockCard
             End Select
 
         End If
+    End Sub
+
+    Protected Sub BtnSubmit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnSubmit.Click
+        Dim dfi As System.Globalization.CultureInfo = System.Globalization.CultureInfo.InvariantCulture
+        Dim StartDate, EndDate As Date
+        If RdoMonth.Checked Then
+            StartDate = New Date(DdlYear.SelectedValue, DdlMonth.SelectedValue, 1)
+            EndDate = StartDate.AddMonths(1).AddDays(-1)
+        Else
+            StartDate = Date.ParseExact(TxtStartDate.Text, "d/M/yyyy", dfi)
+            EndDate = Date.ParseExact(TxtEndDate.Text, "d/M/yyyy", dfi)
+        End If
+
+        Dim Dt_Header As New DataTable
+        Dt_Header.Columns.Add("ColumnName")
+        Dt_Header.Columns.Add("ColumnGroupName")
+        For Each GroupName As String In {"ยกมา", "รับเข้า", "จ่ายออก", "คงเหลือ"}
+            Dt_Header.Rows.Add(Change_Str(0) & GroupName, GroupName)
+            Dt_Header.Rows.Add(Change_Str(1) & GroupName, GroupName)
+        Next
+
+        ' The query names its figures c0 to c7, in the order of the header rows.
+        Dim Dt_Data As DataTable = ClsSql.SearchStockCard(Defaultconn, DdlproductLevel.SelectedValue, StartDate, EndDate)
+        For i As Integer = 0 To Dt_Header.Rows.Count - 1
+            Dt_Data.Columns("c" & i).ColumnName = Dt_Header.Rows(i)("ColumnName")
+        Next
+        Prepare_Add_Data(Dt_Header, Dt_Data)
     End Sub
 
     Protected Sub RdoMonth_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles RdoMonth.CheckedChanged
