@@ -6,7 +6,7 @@ cd "$(dirname "$0")"
 RUN=${TMPDIR:-/tmp}/stockcard
 mkdir -p "$RUN"
 pkgs="mono-devel mono-fastcgi-server4 nginx-light mariadb-server odbc-mariadb unixodbc"
-dpkg -s $pkgs >/dev/null 2>&1 || { apt-get update && apt-get install -y $pkgs; }
+dpkg -s $pkgs >/dev/null 2>&1 || { apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y $pkgs; }
 if ! mariadb -e 'select 1' >/dev/null 2>&1; then
   mkdir -p /run/mysqld && chown mysql:mysql /run/mysqld
   mariadbd-safe >"$RUN/mariadb.log" 2>&1 &

@@ -16,7 +16,8 @@ Public Class ClsSql
     ''' <summary>
     ''' The stock card of a product level from StartDate to EndDate, both days included: per
     ''' material c0/c1 quantity and cost brought forward, c2/c3 received, c4/c5 issued and c6/c7
-    ''' the balance. WITH ROLLUP adds the department, group and grand totals, with -1 ids.
+    ''' the balance. WITH ROLLUP adds the department, group and grand totals, with -1 ids; their code
+    ''' is tested with IFNULL, since MariaDB folds IS NULL on a NOT NULL column before ROLLUP.
     ''' </summary>
     Public Function SearchStockCard(ByVal Conn As OdbcConnection, ByVal ProductLevelID As Integer, ByVal StartDate As Date, ByVal EndDate As Date) As DataTable
         Return Fill(Conn, "SELECT IFNULL(g.MaterialGroupID, -1) AS MaterialGroupID, MAX(g.MaterialGroupName) AS MaterialGroupName," & _
