@@ -6,7 +6,8 @@ cd "$(dirname "$0")"
 RUN=${TMPDIR:-/tmp}/stockcard
 mkdir -p "$RUN"
 pkgs="mono-devel mono-fastcgi-server4 nginx-light mariadb-server odbc-mariadb unixodbc"
-dpkg -s $pkgs >/dev/null 2>&1 || { apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y $pkgs; }
+export DEBIAN_FRONTEND=noninteractive
+apt-get install -y $pkgs >/dev/null || { apt-get update && apt-get install -y $pkgs; }
 if ! mariadb -e 'select 1' >/dev/null 2>&1; then
   mkdir -p /run/mysqld && chown mysql:mysql /run/mysqld
   mariadbd-safe >"$RUN/mariadb.log" 2>&1 &
@@ -35,4 +36,5 @@ CONF
 nginx -c "$RUN/nginx.conf" >"$RUN/nginx.log" 2>&1
 URL=http://127.0.0.1:8080/frm_stockcard.aspx
 for i in $(seq 90); do curl -sf $URL >/dev/null && break; sleep 2; done
-curl -sf $URL >/dev/null && echo "Serving $URL"
+curl -sf $URL >/dev/null || { curl -s $URL | grep -m1 exceptionMessage; exit 1; }
+echo "Serving $URL"
