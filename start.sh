@@ -13,7 +13,7 @@ if ! mariadb -e 'select 1' >/dev/null 2>&1; then
   mariadbd-safe >"$RUN/mariadb.log" 2>&1 &
   for i in $(seq 60); do mariadb -e 'select 1' >/dev/null 2>&1 && break; sleep 1; done
 fi
-mariadb -e "CREATE DATABASE IF NOT EXISTS stockcard CHARACTER SET utf8mb4;
+mariadb -e "DROP DATABASE IF EXISTS stockcard; CREATE DATABASE stockcard CHARACTER SET utf8mb4;
   CREATE USER IF NOT EXISTS stockcard@localhost IDENTIFIED BY 'stockcard';
   CREATE USER IF NOT EXISTS stockcard@'127.0.0.1' IDENTIFIED BY 'stockcard';
   GRANT ALL ON stockcard.* TO stockcard@localhost; GRANT ALL ON stockcard.* TO stockcard@'127.0.0.1';"

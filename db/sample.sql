@@ -6,7 +6,7 @@ INSERT INTO StaffProductLevel VALUES (1, 1), (1, 2), (1, 3), (2, 1), (2, 2);
 INSERT INTO MaterialGroup VALUES (1, 'อาหารสด'), (2, 'เครื่องดื่ม');
 INSERT INTO MaterialDept VALUES (1, 1, 'เนื้อสัตว์'), (2, 1, 'ผัก'), (3, 2, 'น้ำ');
 INSERT INTO Material VALUES (1, 1, 101, 'หมู', 'กก.'), (2, 1, 102, 'ไก่', 'กก.'),
-  (3, 2, 201, 'กะหล่ำ', 'หัว'), (4, 3, 301, 'น้ำดื่ม', 'ขวด');
+  (3, 2, 'A201', 'กะหล่ำ', 'หัว'), (4, 3, 301, 'น้ำดื่ม', 'ขวด');
 SET @m = DATE_FORMAT(CURDATE(), '%Y-%m-01');
 INSERT INTO StockMove VALUES
   (1, 1, @m - INTERVAL 1 DAY, 10, 1000), (1, 1, @m, 5, 500), (1, 1, @m + INTERVAL 1 DAY, -3, -300),

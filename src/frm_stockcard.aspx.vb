@@ -108,6 +108,10 @@ Partial Public Class Frm_StockCard
         End If
     End Sub
 
+    Protected Sub Page_Unload(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Unload
+        Defaultconn.Close()
+    End Sub
+
     Public Sub Prepare_Add_Data(ByVal Dt_Header As DataTable, ByVal Dt_Data As DataTable)
         Dim dt_total As New DataTable
         dt_total.Columns.Add("MaterialCode")
@@ -155,9 +159,9 @@ Partial Public Class Frm_StockCard
         Next
 
         ' This must be stored before DataBind, because RowCreated and RowDataBound read the header
-        ' table from the session during binding. RowCreated also runs when the grid is rebuilt on
-        ' a postback, so the session entry must still be there.
-        Session("dt_header") = Dt_Header
+        ' table from the view state during binding. RowCreated also runs when the grid is rebuilt on
+        ' a postback, so it is kept in the view state, which lasts as long as the grid's own.
+        ViewState("dt_header") = Dt_Header
 
         GridView1.DataSource = dt_total
         GridView1.DataBind()
@@ -176,7 +180,7 @@ Partial Public Class Frm_StockCard
 
     Protected Sub GridView1_RowCreated(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles GridView1.RowCreated
         Dim dt_head As New DataTable
-        dt_head = Session("dt_header")
+        dt_head = ViewState("dt_header")
 
         Dim bForm As Boolean
         Select Case e.Row.RowType
@@ -241,7 +245,7 @@ Partial Public Class Frm_StockCard
         If e.Row.RowType = DataControlRowType.DataRow Then
 
             Dim dt_head As New DataTable
-            dt_head = Session("dt_header")
+            dt_head = ViewState("dt_header")
             For i As Integer = 0 To 3 + dt_head.Rows.Count - 1
 
                 ' Cells 0 and 1 are code and name and stay left-aligned; the unit and the figure
@@ -256,15 +260,15 @@ Partial Public Class Frm_StockCard
 
             Dim op As String = DataBinder.Eval(e.Row.DataItem, "MaterialCode")
 
-            ' The code arrives as a string and is compared with the numeric markers set in
-            ' Prepare_Add_Data. The code cell is blanked so the marker value does not show.
+            ' The code arrives as a string and may hold letters, so it is compared with the markers set in
+            ' Prepare_Add_Data as a string. The code cell is blanked so the marker value does not show.
             Select Case op
-                Case -1
+                Case "-1"
                     e.Row.Font.Bold = True
                     e.Row.Font.Size = FontUnit.Point(14)
                     e.Row.ForeColor = Color.Blue
                     e.Row.Cells(0).Text = ""
-                Case -2
+                Case "-2"
                     e.Row.Cells(0).Text = ""
                     e.Row.Font.Bold = True
                     e.Row.Font.Size = FontUnit.Point(16)

@@ -5,11 +5,19 @@
 Public Class StockCardTests
     Private Const Url As String = "http://127.0.0.1:8080/frm_stockcard.aspx"
     Private Shared ReadOnly First As Date = New Date(Now.Year, Now.Month, 1)
-    Private ReadOnly Client As New HttpClient
+    Private Client As New HttpClient
     Private Html As String
 
     Private Shared Function DMY(ByVal Day As Date) As String
         Return Day.Day & "/" & Day.Month & "/" & Day.Year
+    End Function
+
+    ' The site's database connections that are open, this one included: its user sees only its own.
+    Private Shared Function OpenConnections() As Integer
+        Using Conn As New OdbcConnection("Driver={MariaDB Unicode};Server=127.0.0.1;Database=stockcard;Uid=stockcard;Pwd=stockcard")
+            Conn.Open()
+            Return New OdbcCommand("SELECT COUNT(*) FROM information_schema.PROCESSLIST", Conn).ExecuteScalar()
+        End Using
     End Function
 
     Private Sub Open()
@@ -56,6 +64,10 @@ Public Class StockCardTests
         For Each Box As String In {"TxtStartDate", "TxtEndDate"}
             Assert.Contains("value=""" & DMY(Now) & """ name=""" & Box & """ id=""" & Box & """ onfocus=""this.blur()""", Html)
         Next
+        For i As Integer = 1 To 20
+            Open()
+        Next
+        Assert.Equal(1, OpenConnections())
     End Sub
 
     <Fact>
@@ -86,7 +98,7 @@ Public Class StockCardTests
         Assert.Equal({":101|หมู|กก.|10|1000|5|500|3|300|12|1200",
                       ":102|ไก่|กก.|0|0|4|400|0|0|4|400",
                       "Blue:|รวมหมวด เนื้อสัตว์||10|1000|9|900|3|300|16|1600",
-                      ":201|กะหล่ำ|หัว|0|0|6|120|0|0|6|120",
+                      ":A201|กะหล่ำ|หัว|0|0|6|120|0|0|6|120",
                       "Blue:|รวมหมวด ผัก||0|0|6|120|0|0|6|120",
                       "Blue:|รวมกลุ่ม อาหารสด||10|1000|15|1020|3|300|22|1720",
                       ":301|น้ำดื่ม|ขวด|24|240|0|0|12|120|12|120",
@@ -95,9 +107,13 @@ Public Class StockCardTests
                       "Red:|รวม ทั้งหมด||34|1240|15|1020|15|420|34|1840"}, GridRows())
         Post("__EVENTTARGET", "RdoBetweenDate", "RdoMonth", "RdoMonth", "RdoBetweenDate", "RdoBetweenDate")
         Assert.Equal(10, GridRows().Length)
+        ' A new session, as when the old one has expired: the grid is rebuilt from the view state alone.
+        Client = New HttpClient
+        Post("__EVENTTARGET", "RdoMonth", "RdoMonth", "RdoMonth", "RdoBetweenDate", "RdoBetweenDate")
+        Assert.Equal(10, GridRows().Length)
     End Sub
 
-    ' From the 2nd to the 3rd: the move on the 1st is brought forward, and 201 moves first on the 4th.
+    ' From the 2nd to the 3rd: the move on the 1st is brought forward, and A201 moves first on the 4th.
     <Fact>
     Public Sub SubmitBetweenTwoDatesShowsTheirStockCard()
         Open()
