@@ -22,8 +22,8 @@ Public Class ClsSql
     Public Function SearchStockCard(ByVal Conn As OdbcConnection, ByVal ProductLevelID As Integer, ByVal StartDate As Date, ByVal EndDate As Date) As DataTable
         Return Fill(Conn, "SELECT IFNULL(g.MaterialGroupID, -1) AS MaterialGroupID, MAX(g.MaterialGroupName) AS MaterialGroupName," & _
             " IFNULL(d.MaterialDeptID, -1) AS MaterialDeptID, MAX(d.MaterialDeptName) AS MaterialDeptName," & _
-            " IF(IFNULL(m.MaterialCode, -1) = -1, -1, MAX(m.MaterialID)) AS MaterialId, m.MaterialCode, MAX(m.MaterialName) AS MaterialName," & _
-            " IF(IFNULL(m.MaterialCode, -1) = -1, '', MAX(m.UnitName)) AS UnitName, SUM(IF(s.InPeriod, 0, s.Qty)) AS c0, SUM(IF(s.InPeriod, 0, s.CostEx)) AS c1," & _
+            " IF(IFNULL(m.MaterialCode, '-1') = '-1', -1, MAX(m.MaterialID)) AS MaterialId, m.MaterialCode, MAX(m.MaterialName) AS MaterialName," & _
+            " IF(IFNULL(m.MaterialCode, '-1') = '-1', '', MAX(m.UnitName)) AS UnitName, SUM(IF(s.InPeriod, 0, s.Qty)) AS c0, SUM(IF(s.InPeriod, 0, s.CostEx)) AS c1," & _
             " SUM(IF(s.InPeriod AND s.Qty > 0, s.Qty, 0)) AS c2, SUM(IF(s.InPeriod AND s.Qty > 0, s.CostEx, 0)) AS c3," & _
             " -SUM(IF(s.InPeriod AND s.Qty < 0, s.Qty, 0)) AS c4, -SUM(IF(s.InPeriod AND s.Qty < 0, s.CostEx, 0)) AS c5," & _
             " SUM(s.Qty) AS c6, SUM(s.CostEx) AS c7" & _
