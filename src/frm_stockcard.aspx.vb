@@ -94,7 +94,7 @@ Partial Public Class Frm_StockCard
             End If
 
             dtSection = ClsSql.SearchProLevelID(Defaultconn, StaffID, -1)
-            ClsFunc.AddDataTableIntoCbo(dtSection, DdlproductLevel, "ProductLevelName", "ProductLevelId", "0", False, CType(0, ClsFunction._TypeList))
+            ClsFunc.AddDataTableIntoCbo(dtSection, DdlproductLevel, "ProductLevelName", "ProductLevelId", "0", False, ClsFunction._TypeList.Normal)
             Add_Month()
             ' This relies on item i holding month i + 1, as Add_Month builds it.
             DdlMonth.SelectedIndex = Now.Month - 1
