@@ -85,7 +85,7 @@ Partial Public Class Frm_StockCard
             TxtStartDate.Attributes.Add("onfocus", "this.blur()")
             TxtEndDate.Attributes.Add("onfocus", "this.blur()")
 
-            Dim dtSection As New DataTable
+            Dim dtSection As DataTable
             ' With no staff in the session, product levels are searched as staff 2.
             If Session("StaffID") Is Nothing Then
                 StaffID = 2
@@ -179,7 +179,7 @@ Partial Public Class Frm_StockCard
     End Function
 
     Protected Sub GridView1_RowCreated(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles GridView1.RowCreated
-        Dim dt_head As New DataTable
+        Dim dt_head As DataTable
         dt_head = ViewState("dt_header")
 
         Dim bForm As Boolean
@@ -204,7 +204,7 @@ Partial Public Class Frm_StockCard
                 Dim x As String = dt_head.Rows(0)("ColumnGroupName")
                 Dim s As Integer = 0
 
-                For i As Integer = 0 To 0 + dt_head.Rows.Count - 1
+                For i As Integer = 0 To dt_head.Rows.Count - 1
                     If x = dt_head.Rows(i)("ColumnGroupName") Then
                         s = s + 1
                         bForm = False
@@ -244,7 +244,7 @@ Partial Public Class Frm_StockCard
 
         If e.Row.RowType = DataControlRowType.DataRow Then
 
-            Dim dt_head As New DataTable
+            Dim dt_head As DataTable
             dt_head = ViewState("dt_header")
             For i As Integer = 0 To 3 + dt_head.Rows.Count - 1
 
