@@ -1,6 +1,4 @@
 -- Sample data: staff 2 sees levels 1 and 2 but not 3. Moves are dated from the first of this month (@m).
-DELETE FROM ProductLevel; DELETE FROM StaffProductLevel; DELETE FROM MaterialGroup;
-DELETE FROM MaterialDept; DELETE FROM Material; DELETE FROM StockMove;
 INSERT INTO ProductLevel VALUES (1, 'คลังกลาง'), (2, 'ครัว'), (3, 'บาร์');
 INSERT INTO StaffProductLevel VALUES (1, 1), (1, 2), (1, 3), (2, 1), (2, 2);
 INSERT INTO MaterialGroup VALUES (1, 'อาหารสด'), (2, 'เครื่องดื่ม');
